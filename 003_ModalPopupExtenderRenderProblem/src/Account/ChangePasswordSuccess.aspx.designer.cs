@@ -1,0 +1,6 @@
+namespace ModalPopupExtenderRenderProblem.Account {
+    
+    
+    public partial class ChangePasswordSuccess {
+    }
+}

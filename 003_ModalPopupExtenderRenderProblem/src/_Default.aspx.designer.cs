@@ -1,0 +1,6 @@
+namespace ModalPopupExtenderRenderProblem {
+    
+    
+    public partial class _Default {
+    }
+}

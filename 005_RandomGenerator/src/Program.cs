@@ -1,0 +1,44 @@
+using NPOI.HSSF.UserModel;
+using System;
+using System.IO;
+
+namespace RandomGenerator
+{
+    class Program
+    {
+        static void Main(string[] args)
+        {
+
+            HSSFWorkbook hssfworkbook = null;
+            // The workbook is read fully inside the using block, so the stream can close before
+            // the sheet is walked.
+            using (FileStream file = new FileStream("Book1.xls", FileMode.Open, FileAccess.ReadWrite))
+            {
+                hssfworkbook = new HSSFWorkbook(file, true);
+            }
+
+            HSSFSheet sheet1 = hssfworkbook.GetSheet("Sheet1");
+            HSSFFormulaEvaluator eva = new HSSFFormulaEvaluator(hssfworkbook);
+            foreach (HSSFRow row in sheet1)
+            {
+                foreach (HSSFCell c in row)
+                {
+                    // 判断c不为空
+                    if (c != null)
+                    {
+                        // CellType 2 is compared as a raw number; only cells of that type are
+                        // recalculated, and all others are skipped.
+                        if (c.CellType == 2) // 判断其中是否有公式
+                        {
+                            // The formula is evaluated before reading, so the printed value is the
+                            // recalculated result rather than the cached one.
+                            eva.EvaluateFormulaCell(c);
+                            Console.WriteLine(c.NumericCellValue.ToString()); // 此处只输出了数值，可以根据情况对字符串类型进行输出
+                        }
+                    }
+                }
+            }
+            Console.ReadLine();
+        }
+    }
+}
