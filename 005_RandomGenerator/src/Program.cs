@@ -17,7 +17,7 @@ namespace RandomGenerator
                 hssfworkbook = new HSSFWorkbook(file, true);
             }
 
-            HSSFSheet sheet1 = hssfworkbook.GetSheet("Sheet1");
+            HSSFSheet sheet1 = (HSSFSheet)hssfworkbook.GetSheet("Sheet1");
             HSSFFormulaEvaluator eva = new HSSFFormulaEvaluator(hssfworkbook);
             foreach (HSSFRow row in sheet1)
             {
@@ -28,7 +28,7 @@ namespace RandomGenerator
                     {
                         // CellType 2 is compared as a raw number; only cells of that type are
                         // recalculated, and all others are skipped.
-                        if (c.CellType == 2) // 判断其中是否有公式
+                        if ((int)c.CellType == 2) // 判断其中是否有公式
                         {
                             // The formula is evaluated before reading, so the printed value is the
                             // recalculated result rather than the cached one.

@@ -1,0 +1,13 @@
+#!/usr/bin/env bash
+# Installs what is missing, starts what the tests need, builds every part and runs all tests.
+set -euo pipefail
+cd "$(dirname "$0")"
+
+packages="mono-devel"
+missing=$(for p in $packages; do dpkg -s "$p" >/dev/null 2>&1 || echo "$p"; done)
+if [ -n "$missing" ]; then
+  apt-get update -qq
+  DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $missing
+fi
+
+dotnet test PrinterTools.sln
