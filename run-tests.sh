@@ -3,11 +3,14 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 
-packages="mono-devel mono-4.0-service"
+packages="mono-devel mono-4.0-service postgresql"
 missing=$(for p in $packages; do dpkg -s "$p" >/dev/null 2>&1 || echo "$p"; done)
 if [ -n "$missing" ]; then
   apt-get update -qq
   DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $missing
 fi
+
+# 002's database listeners: the SQL Server stand-in and PostgreSQL behind it.
+bash stubs/SqlServer/start.sh
 
 dotnet test PrinterTools.sln

@@ -21,7 +21,7 @@ namespace PrinterQueueWatch
         public string Status { get; } = "";
         public int PagesPrinted { get; }
         public bool Paused { get; }
-        public bool Deleted { get; }
+        public bool Deleted { get; internal set; }
         public bool Deleting { get; }
         public bool Printed { get; }
         public bool Printing { get; }

@@ -70,7 +70,10 @@ namespace PrinterQueueWatch
                     return;
                 }
                 if (kind == JobEvent.Deleted)
+                {
                     _jobs.Remove(name);
+                    job.Deleted = true;
+                }
                 job.Document = name;
                 ReadSpoolFile(job, path);
                 EventHandler<PrintJobEventArgs> handler = kind == JobEvent.Added ? JobAdded : kind == JobEvent.Set ? JobSet : kind == JobEvent.Written ? JobWritten : JobDeleted;
