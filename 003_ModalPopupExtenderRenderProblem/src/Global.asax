@@ -1,0 +1,1 @@
+<%@ Application Codebehind="Global.asax.cs" Inherits="ModalPopupExtenderRenderProblem.Global" Language="C#" %>
