@@ -36,6 +36,7 @@ namespace sdcardtest.Tests {
 			File.WriteAllText(PanicFile, "0123456789abcdefghijklmnopq\n");
 			Assert.Equal("Hello Netduino!!!\nijklmnopq\n\n", RunOnBoard());
 			Assert.Equal("Hello Netduino!!!\nijklmnopq\n", File.ReadAllText(PanicFile));
+			File.Delete(PanicFile);
 		}
 	}
 }

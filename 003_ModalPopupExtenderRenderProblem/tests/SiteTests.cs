@@ -21,8 +21,8 @@ namespace ModalPopupExtenderRenderProblem.Tests
             page = browser.Click("ShowMessageButton");
             Assert.Contains("display:block", Style(page, "MessageBox_MessageBoxPanel"));
             Assert.Contains("MessageBox_MessageBoxPopupExtender_backgroundElement", page);
-            Assert.Contains(">Hello and good luck</span>", page);
-            Assert.Contains(">This is the messagebox.</span>", page);
+            Assert.Contains("id=\"MessageBox_lbHeader\" style=\"font-weight:bold;\">This is the messagebox.</span>", page);
+            Assert.Contains("id=\"MessageBox_lbBody\">Hello and good luck</span>", page);
             Assert.Contains("MessageBox$OKButton", page);
             Assert.DoesNotContain("MessageBox$CancelButton", page);
             Assert.DoesNotContain("MessageBox$YesButton", page);

@@ -47,6 +47,11 @@ namespace SqlServerStandIn
             }
             catch (IOException)
             {
+                // The client went away.
+            }
+            catch (Exception ex)
+            {
+                Console.WriteLine(ex);
             }
             finally
             {
