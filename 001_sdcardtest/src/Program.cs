@@ -5,9 +5,8 @@ using Microsoft.SPOT;
 namespace sdcardtest {
 	public class SD_CARD {
 		static void Main() {
-			// OpenOrCreate keeps existing bytes, so a longer old file leaves its tail after the
-			// new line, and the read below returns it too.
-			FileStream aFile = new FileStream(@"\SD\panic.txt", FileMode.OpenOrCreate);
+			// Create empties an existing file, so a longer old file leaves no tail after the new line.
+			FileStream aFile = new FileStream(@"\SD\panic.txt", FileMode.Create);
 			try {
 				StreamWriter aWriter = new StreamWriter(aFile);
 				aWriter.WriteLine("Hello Netduino!!!"); //Text to Write.

@@ -31,11 +31,11 @@ namespace sdcardtest.Tests {
 		}
 
 		[Fact]
-		public void LongerOldFileKeepsItsTailAfterTheNewLine() {
+		public void LongerOldFileIsReplacedByTheNewLine() {
 			Directory.CreateDirectory(Card);
 			File.WriteAllText(PanicFile, "0123456789abcdefghijklmnopq\n");
-			Assert.Equal("Hello Netduino!!!\nijklmnopq\n\n", RunOnBoard());
-			Assert.Equal("Hello Netduino!!!\nijklmnopq\n", File.ReadAllText(PanicFile));
+			Assert.Equal("Hello Netduino!!!\n\n", RunOnBoard());
+			Assert.Equal("Hello Netduino!!!\n", File.ReadAllText(PanicFile));
 			File.Delete(PanicFile);
 		}
 	}
