@@ -1,4 +1,5 @@
 using NPOI.HSSF.UserModel;
+using NPOI.SS.UserModel;
 using System;
 using System.IO;
 
@@ -31,9 +32,14 @@ namespace RandomGenerator
                         if ((int)c.CellType == 2) // 判断其中是否有公式
                         {
                             // The formula is evaluated before reading, so the printed value is the
-                            // recalculated result rather than the cached one.
-                            eva.EvaluateFormulaCell(c);
-                            Console.WriteLine(c.NumericCellValue.ToString()); // 此处只输出了数值，可以根据情况对字符串类型进行输出
+                            // recalculated result rather than the cached one; each result is read by its type.
+                            switch (eva.EvaluateFormulaCell(c))
+                            {
+                                case CellType.Numeric: Console.WriteLine(c.NumericCellValue.ToString()); break;
+                                case CellType.String: Console.WriteLine(c.StringCellValue); break;
+                                case CellType.Boolean: Console.WriteLine(c.BooleanCellValue ? "TRUE" : "FALSE"); break;
+                                case CellType.Error: Console.WriteLine(FormulaError.ForInt(c.ErrorCellValue).String); break;
+                            }
                         }
                     }
                 }

@@ -26,6 +26,10 @@ namespace RandomGenerator.Tests
             row.CreateCell(0).SetCellFormula("RAND()");
             row.CreateCell(1).SetCellValue(1.5);
             row.CreateCell(2).SetCellFormula("(A1+B1)/2");
+            row = sheet.CreateRow(3);
+            row.CreateCell(0).SetCellFormula("C1&\"!\"");
+            row.CreateCell(1).SetCellFormula("A1>B1");
+            row.CreateCell(2).SetCellFormula("A1/0");
             using (var file = File.Create(Path.Combine(folder, "Book1.xls")))
                 workbook.Write(file);
 
@@ -43,8 +47,8 @@ namespace RandomGenerator.Tests
                 process.WaitForExit();
             }
 
-            Assert.Equal(4, lines.Length);
-            Assert.Equal(new[] { "42", "13", "6.5" }, new[] { lines[0], lines[1], lines[3] });
+            Assert.Equal(7, lines.Length);
+            Assert.Equal(new[] { "42", "13", "6.5", "text!", "FALSE", "#DIV/0!" }, new[] { lines[0], lines[1], lines[3], lines[4], lines[5], lines[6] });
             double random = double.Parse(lines[2], CultureInfo.CurrentCulture);
             Assert.True(random >= 0 && random < 1, lines[2]);
         }
