@@ -82,5 +82,16 @@ namespace ModalPopupExtenderRenderProblem.Tests
                 Assert.False(PopupShown(box));
             }
         }
+
+        [Fact]
+        public void AFollowUpMessageShownByTheHandlerStaysOpen()
+        {
+            MessageBox box = Build();
+            box.Show("Caption", "Text");
+            box.DialogResult += (sender, e) => box.Show("Follow-up", "Next");
+            typeof(MessageBox).GetMethod("OnOkClicked", Declared).Invoke(box, new object[] { box, EventArgs.Empty });
+            Assert.True(PopupShown(box));
+            Assert.Equal("Next", Child<Label>(box, "lbBody").Text);
+        }
     }
 }

@@ -98,19 +98,11 @@ namespace ModalPopupExtenderRenderProblem.Dialogs
             SignalDialogresult("No");
         }
         /// <summary>
-        /// Raises DialogResult with the hint and the result name, then closes the dialog in the
-        /// same way it was opened. The event runs before the close, so handlers may call Show
-        /// again.
+        /// Closes the dialog in the same way it was opened, then raises DialogResult with the hint
+        /// and the result name. The event runs after the close, so handlers may call Show again.
         /// </summary>
         private void SignalDialogresult(string result)
         {
-            if (DialogResult != null)
-            {
-                MessageBoxEventArgs args = new MessageBoxEventArgs();
-                args.Hint = Hint;
-                args.Result = result;
-                DialogResult(this, args);
-            }
             if (MessageBoxPopupExtender.Enabled)
             {
                 MessageBoxPopupExtender.Hide();
@@ -118,6 +110,13 @@ namespace ModalPopupExtenderRenderProblem.Dialogs
             else
             {
                 MessageBoxPanel.Visible = false;
+            }
+            if (DialogResult != null)
+            {
+                MessageBoxEventArgs args = new MessageBoxEventArgs();
+                args.Hint = Hint;
+                args.Result = result;
+                DialogResult(this, args);
             }
         }
     }
