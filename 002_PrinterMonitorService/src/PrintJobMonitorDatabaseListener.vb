@@ -123,9 +123,9 @@ Public Class PrintJobMonitorDatabaseListener
 
         ' BeginInvoke runs AsynchJobAdded on a thread-pool thread and returns at once, so the
         ' caller is not held up by the database. The arguments are positional and must keep
-        ' the delegate's order. The last two are the completion callback and a state object,
-        ' which is Nothing because the callback does not read it.
-        X.BeginInvoke(PrinterName, Username, Document, Machinename, Pages, Copies, Submitted, PaperType, Landscape, Colour, PaperSource, PrinterResolution, Paused, Deleted, Deleting, Printed, Printing, InError, Offline, PaperOut, UserInterventionRequired, DataType, PaperWidth, PaperHeight, PrinterResolutionX, PrinterResolutionY, NotifyUserName, PrintProcessorName, DriverName, Parameters, QueuedTime, JobSize, JobId, AddressOf AsynchJobAddComplete, Nothing)
+        ' the delegate's order. The last two are the completion callback and the delegate
+        ' itself, with which the callback ends the call.
+        X.BeginInvoke(PrinterName, Username, Document, Machinename, Pages, Copies, Submitted, PaperType, Landscape, Colour, PaperSource, PrinterResolution, Paused, Deleted, Deleting, Printed, Printing, InError, Offline, PaperOut, UserInterventionRequired, DataType, PaperWidth, PaperHeight, PrinterResolutionX, PrinterResolutionY, NotifyUserName, PrintProcessorName, DriverName, Parameters, QueuedTime, JobSize, JobId, AddressOf AsynchJobAddComplete, X)
     End Sub
     ''' <summary>
     ''' This parameter list must match AsynchJobDeleted, which AddressOf binds to. It carries
@@ -184,7 +184,7 @@ Public Class PrintJobMonitorDatabaseListener
         ' Each event runs on its own pool thread with no ordering between them. A delete for a
         ' JobId can therefore reach the database before the add or set for the same job, and
         ' the procedures get no ordering guarantee from this class.
-        X.BeginInvoke(PrinterName, Username, Document, Machinename, Pages, Copies, Submitted, Status, PagesPrinted, Paused, Deleted, Deleting, Printed, Printing, InError, Offline, PaperOut, UserInterventionRequired, QueuedTime, JobSize, JobId, AddressOf AsynchJobDeleteComplete, Nothing)
+        X.BeginInvoke(PrinterName, Username, Document, Machinename, Pages, Copies, Submitted, Status, PagesPrinted, Paused, Deleted, Deleting, Printed, Printing, InError, Offline, PaperOut, UserInterventionRequired, QueuedTime, JobSize, JobId, AddressOf AsynchJobDeleteComplete, X)
     End Sub
     ''' <summary>
     ''' This parameter list must match AsynchJobSet, which AddressOf binds to. It is the same
@@ -239,7 +239,7 @@ Public Class PrintJobMonitorDatabaseListener
         Dim X As JobSetEvent
         X = New JobSetEvent(AddressOf AsynchJobSet)
         ' Same pattern as OnJobAdded, with AsynchJobSetComplete tracing the end of the call.
-        X.BeginInvoke(PrinterName, Username, Document, Machinename, Pages, Copies, Submitted, Status, PagesPrinted, Paused, Deleted, Deleting, Printed, Printing, InError, Offline, PaperOut, UserInterventionRequired, QueuedTime, JobSize, JobId, AddressOf AsynchJobSetComplete, Nothing)
+        X.BeginInvoke(PrinterName, Username, Document, Machinename, Pages, Copies, Submitted, Status, PagesPrinted, Paused, Deleted, Deleting, Printed, Printing, InError, Offline, PaperOut, UserInterventionRequired, QueuedTime, JobSize, JobId, AddressOf AsynchJobSetComplete, X)
     End Sub
     ''' <summary>
     ''' This parameter list must match AsynchJobWritten, which AddressOf binds to. It is the
@@ -295,7 +295,7 @@ Public Class PrintJobMonitorDatabaseListener
         X = New JobWrittenEvent(AddressOf AsynchJobWritten)
         ' Same pattern as OnJobAdded, with AsynchJobWrittenComplete tracing the end of the
         ' call.
-        X.BeginInvoke(PrinterName, Username, Document, Machinename, Pages, Copies, Submitted, Status, PagesPrinted, Paused, Deleted, Deleting, Printed, Printing, InError, Offline, PaperOut, UserInterventionRequired, QueuedTime, JobSize, JobId, AddressOf AsynchJobWrittenComplete, Nothing)
+        X.BeginInvoke(PrinterName, Username, Document, Machinename, Pages, Copies, Submitted, Status, PagesPrinted, Paused, Deleted, Deleting, Printed, Printing, InError, Offline, PaperOut, UserInterventionRequired, QueuedTime, JobSize, JobId, AddressOf AsynchJobWrittenComplete, X)
     End Sub
 #End Region
 
@@ -433,7 +433,7 @@ Public Class PrintJobMonitorDatabaseListener
                     ' At verbose level every parameter value is written to trace output, with
                     ' its size, including user, document and machine names.
                     For Each p In .Parameters
-                        Trace.WriteLine(p.ParameterName & "=" & p.Value.ToString & "(" & p.Size & ")")
+                        Trace.WriteLine(p.ParameterName & "=" & Convert.ToString(p.Value) & "(" & p.Size & ")")
                     Next
                 End If
             Finally
@@ -514,14 +514,14 @@ Public Class PrintJobMonitorDatabaseListener
                 If PrinterMonitoringService.ApplicationTracing.TraceVerbose Then
                     Dim p As SqlClient.SqlParameter
                     For Each p In .Parameters
-                        Trace.WriteLine(p.ParameterName & "=" & p.Value.ToString & "(" & p.Size & ")")
+                        Trace.WriteLine(p.ParameterName & "=" & Convert.ToString(p.Value) & "(" & p.Size & ")")
                     Next
                 End If
+            Finally
+                ' As in AsynchJobAdded, Close runs whether or not ExecuteNonQuery throws.
+                scnSQL.Close()
             End Try
         End With
-        ' Close comes after End Try, which the caught SqlException path also reaches, so a
-        ' failed procedure call still closes the connection.
-        scnSQL.Close()
     End Sub
     ''' <summary>
     ''' This runs on a pool thread and calls OnJobSet for a change to a queued job.
@@ -592,13 +592,14 @@ Public Class PrintJobMonitorDatabaseListener
                 If PrinterMonitoringService.ApplicationTracing.TraceVerbose Then
                     Dim p As SqlClient.SqlParameter
                     For Each p In .Parameters
-                        Trace.WriteLine(p.ParameterName & "=" & p.Value.ToString & "(" & p.Size & ")")
+                        Trace.WriteLine(p.ParameterName & "=" & Convert.ToString(p.Value) & "(" & p.Size & ")")
                     Next
                 End If
+            Finally
+                ' As in AsynchJobAdded, Close runs whether or not ExecuteNonQuery throws.
+                scnSQL.Close()
             End Try
         End With
-        ' As in AsynchJobDeleted, the SqlException path falls through to this Close.
-        scnSQL.Close()
     End Sub
     ''' <summary>
     ''' This runs on a pool thread and calls OnJobWritten.
@@ -669,38 +670,59 @@ Public Class PrintJobMonitorDatabaseListener
                 If PrinterMonitoringService.ApplicationTracing.TraceVerbose Then
                     Dim p As SqlClient.SqlParameter
                     For Each p In .Parameters
-                        Trace.WriteLine(p.ParameterName & "=" & p.Value.ToString & "(" & p.Size & ")")
+                        Trace.WriteLine(p.ParameterName & "=" & Convert.ToString(p.Value) & "(" & p.Size & ")")
                     Next
                 End If
+            Finally
+                ' As in AsynchJobAdded, Close runs whether or not ExecuteNonQuery throws.
+                scnSQL.Close()
             End Try
         End With
-        ' As in AsynchJobDeleted, the SqlException path falls through to this Close.
-        scnSQL.Close()
     End Sub
     ''' <summary>
-    ''' This runs on a pool thread when AsynchJobAdded ends, whether or not it threw. It only
-    ''' traces, so its timestamp marks the end of the background call.
+    ''' This runs on a pool thread when AsynchJobAdded ends. It ends the call and traces its
+    ''' exception, if it threw, or its completion, whose timestamp marks the end of the call.
     ''' </summary>
     Protected Sub AsynchJobAddComplete(ByVal ar As IAsyncResult)
-        If PrinterMonitoringService.ApplicationTracing.TraceVerbose Then Trace.WriteLine("OnJobAdd completed at " & Date.Now.TimeOfDay.ToString, Me.GetType.ToString)
+        Try
+            CType(ar.AsyncState, JobAddedEvent).EndInvoke(ar)
+            If PrinterMonitoringService.ApplicationTracing.TraceVerbose Then Trace.WriteLine("OnJobAdd completed at " & Date.Now.TimeOfDay.ToString, Me.GetType.ToString)
+        Catch e As Exception
+            Trace.WriteLine(e.Message)
+        End Try
     End Sub
     ''' <summary>
-    ''' This runs when AsynchJobDeleted ends, whether or not it threw, and only traces.
+    ''' This runs when AsynchJobDeleted ends, and ends the call as above.
     ''' </summary>
     Protected Sub AsynchJobDeleteComplete(ByVal ar As IAsyncResult)
-        If PrinterMonitoringService.ApplicationTracing.TraceVerbose Then Trace.WriteLine("OnJobDelete completed at " & Date.Now.TimeOfDay.ToString, Me.GetType.ToString)
+        Try
+            CType(ar.AsyncState, JobDeletedEvent).EndInvoke(ar)
+            If PrinterMonitoringService.ApplicationTracing.TraceVerbose Then Trace.WriteLine("OnJobDelete completed at " & Date.Now.TimeOfDay.ToString, Me.GetType.ToString)
+        Catch e As Exception
+            Trace.WriteLine(e.Message)
+        End Try
     End Sub
     ''' <summary>
-    ''' This runs when AsynchJobWritten ends, whether or not it threw, and only traces.
+    ''' This runs when AsynchJobWritten ends, and ends the call as above.
     ''' </summary>
     Protected Sub AsynchJobWrittenComplete(ByVal ar As IAsyncResult)
-        If PrinterMonitoringService.ApplicationTracing.TraceVerbose Then Trace.WriteLine("OnJobWritten completed at " & Date.Now.TimeOfDay.ToString, Me.GetType.ToString)
+        Try
+            CType(ar.AsyncState, JobWrittenEvent).EndInvoke(ar)
+            If PrinterMonitoringService.ApplicationTracing.TraceVerbose Then Trace.WriteLine("OnJobWritten completed at " & Date.Now.TimeOfDay.ToString, Me.GetType.ToString)
+        Catch e As Exception
+            Trace.WriteLine(e.Message)
+        End Try
     End Sub
     ''' <summary>
-    ''' This runs when AsynchJobSet ends, whether or not it threw, and only traces.
+    ''' This runs when AsynchJobSet ends, and ends the call as above.
     ''' </summary>
     Protected Sub AsynchJobSetComplete(ByVal ar As IAsyncResult)
-        If PrinterMonitoringService.ApplicationTracing.TraceVerbose Then Trace.WriteLine("OnJobSet completed at " & Date.Now.TimeOfDay.ToString, Me.GetType.ToString)
+        Try
+            CType(ar.AsyncState, JobSetEvent).EndInvoke(ar)
+            If PrinterMonitoringService.ApplicationTracing.TraceVerbose Then Trace.WriteLine("OnJobSet completed at " & Date.Now.TimeOfDay.ToString, Me.GetType.ToString)
+        Catch e As Exception
+            Trace.WriteLine(e.Message)
+        End Try
     End Sub
 
 

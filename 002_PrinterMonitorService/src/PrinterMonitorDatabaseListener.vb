@@ -220,7 +220,7 @@ Inherits PrinterMonitorListenerBase
 				For Each objParameter In objDBcmd.Parameters
 					' For the three VarChar parameters Size shows the declared cap. For the rest
 					' it shows the size inferred from the value.
-					Trace.WriteLine(objParameter.ParameterName & "=" & objParameter.Value.ToString & "(" & objParameter.Size & ")")
+					Trace.WriteLine(objParameter.ParameterName & "=" & Convert.ToString(objParameter.Value) & "(" & objParameter.Size & ")")
 				Next
 			End If
 

@@ -23,12 +23,17 @@ Public Class DatabaseListenerTests
         Assert.Equal(expected, Query(sql))
     End Sub
 
-    Private Shared Function Traced(ByVal action As Action) As String
+    ' Traces the action and, for background calls, waits until one of the awaited texts is traced.
+    Private Shared Function Traced(ByVal action As Action, ByVal ParamArray awaited() As String) As String
         Dim output As New StringWriter
         Dim listener As New TextWriterTraceListener(output)
         Trace.Listeners.Add(listener)
         Try
             action()
+            Dim deadline As Date = Date.Now.AddSeconds(20)
+            While awaited.Length > 0 AndAlso Not awaited.Any(Function(text) output.ToString().Contains(text)) AndAlso Date.Now < deadline
+                Thread.Sleep(100)
+            End While
         Finally
             Trace.Listeners.Remove(listener)
         End Try
@@ -77,8 +82,24 @@ Public Class DatabaseListenerTests
     Public Sub ProcedureErrorReachesTheSqlExceptionHandler()
         Dim listener As New PrinterMonitorDatabaseListener
         listener.CommandLine = "server=127.0.0.1;database=postgres;uid=printmon;pwd=printmon"
-        Dim log As String = Traced(Sub() listener.OnPrinterInformationChanged("Nowhere", "", "", 0, True, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, "", "", "", "", "", "", "", ""))
+        Dim log As String = Traced(Sub() listener.OnPrinterInformationChanged("Nowhere", Nothing, "", 0, True, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, "", "", "", "", "", "", "", ""))
         Assert.Contains("OnPrinterInformationChanged: procedure onprinterinformationchanged(", log)
         Assert.Contains("@PrinterName=Nowhere", log)
+        Assert.Contains("@Location=(1024)", log)
+    End Sub
+
+    <Fact>
+    Public Sub BackgroundCallFailuresAreTracedNotReportedAsCompleted()
+        Dim refused As New PrintJobMonitorDatabaseListener
+        refused.CommandLine = "server=127.0.0.1;database=printmon;uid=printmon;pwd=wrong"
+        Dim log As String = Traced(Sub() refused.OnJobSet("Nowhere", "user", "doc", "pc", 1, 1, Date.Now, "", 0, False, False, False, False, False, False, False, False, False, 0, 0, 1), "OnJobSet completed", "Login failed")
+        Assert.Contains("Login failed for user 'printmon'", log)
+        Assert.DoesNotContain("OnJobSet completed", log)
+
+        Dim missing As New PrintJobMonitorDatabaseListener
+        missing.CommandLine = "server=127.0.0.1;database=postgres;uid=printmon;pwd=printmon"
+        log = Traced(Sub() missing.OnJobAdded("Nowhere", "user", Nothing, "pc", 1, 1, Date.Now, "", False, False, "", "", False, False, False, False, False, False, False, False, False, "RAW", 0, 0, 0, 0, "", "", "", "", 0, 0, 1), "OnJobAdd completed", "Object reference")
+        Assert.Contains("OnJobAdded: procedure onjobadded(", log)
+        Assert.Contains("@Document=(255)", log)
     End Sub
 End Class
