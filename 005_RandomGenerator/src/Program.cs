@@ -27,9 +27,8 @@ namespace RandomGenerator
                     // 判断c不为空
                     if (c != null)
                     {
-                        // CellType 2 is compared as a raw number; only cells of that type are
-                        // recalculated, and all others are skipped.
-                        if ((int)c.CellType == 2) // 判断其中是否有公式
+                        // Only formula cells are recalculated; all others are skipped.
+                        if (c.CellType == CellType.Formula) // 判断其中是否有公式
                         {
                             // The formula is evaluated before reading, so the printed value is the
                             // recalculated result rather than the cached one; each result is read by its type.
