@@ -361,7 +361,6 @@ Public Class PrintJobMonitorDatabaseListener
         ' its default for it, or fails if it has none.
         Dim cmdSQL As New SqlClient.SqlCommand(JobAddedStoredProcName, scnSQL)
         With cmdSQL
-            Dim QueryResult As Integer
             ' With CommandType.StoredProcedure, SqlClient binds parameters by name, so the
             ' order of the Add calls below does not matter. JobId sits in mid-list here and
             ' second in AsynchJobWritten. Every name must still match a parameter of
@@ -415,7 +414,7 @@ Public Class PrintJobMonitorDatabaseListener
                 ' An SqlException from the procedure is caught and only traced. The event is
                 ' not retried, and nothing goes back to the caller, which has already
                 ' returned.
-                QueryResult = .ExecuteNonQuery()
+                .ExecuteNonQuery()
             Catch e As SqlClient.SqlException
                 ' This line is written at every trace level. The per-error detail below needs
                 ' the warning switch, and the parameter dump needs verbose.
@@ -475,7 +474,6 @@ Public Class PrintJobMonitorDatabaseListener
         End If
         Dim cmdSQL As New SqlClient.SqlCommand(JobDeletedStoredProcName, scnSQL)
         With cmdSQL
-            Dim QueryResult As Integer
             .CommandType = CommandType.StoredProcedure
             .Parameters.Add("@PrinterName", SqlDbType.VarChar, FIELDSIZE_PRINTERNAME).Value = PrinterName
             .Parameters.Add("@Username", SqlDbType.VarChar, FIELDSIZE_USERNAME).Value = Username
@@ -502,7 +500,7 @@ Public Class PrintJobMonitorDatabaseListener
             .Parameters.AddWithValue("@JobSize", JobSize)
             .Parameters.AddWithValue("@JobId", JobId)
             Try
-                QueryResult = .ExecuteNonQuery()
+                .ExecuteNonQuery()
             Catch e As SqlClient.SqlException
                 Trace.WriteLine(e.Message)
                 If PrinterMonitoringService.ApplicationTracing.TraceWarning Then
@@ -554,7 +552,6 @@ Public Class PrintJobMonitorDatabaseListener
         End If
         Dim cmdSQL As New SqlClient.SqlCommand(JobSetStoredProcName, scnSQL)
         With cmdSQL
-            Dim QueryResult As Integer
             .CommandType = CommandType.StoredProcedure
             .Parameters.Add("@PrinterName", SqlDbType.VarChar, FIELDSIZE_PRINTERNAME).Value = PrinterName
             .Parameters.Add("@Username", SqlDbType.VarChar, FIELDSIZE_USERNAME).Value = Username
@@ -580,7 +577,7 @@ Public Class PrintJobMonitorDatabaseListener
             .Parameters.AddWithValue("@JobSize", JobSize)
             .Parameters.AddWithValue("@JobId", JobId)
             Try
-                QueryResult = .ExecuteNonQuery()
+                .ExecuteNonQuery()
             Catch e As SqlClient.SqlException
                 Trace.WriteLine(e.Message)
                 If PrinterMonitoringService.ApplicationTracing.TraceWarning Then
@@ -632,7 +629,6 @@ Public Class PrintJobMonitorDatabaseListener
         End If
         Dim cmdSQL As New SqlClient.SqlCommand(JobWrittenStoredProcName, scnSQL)
         With cmdSQL
-            Dim QueryResult As Integer
             .CommandType = CommandType.StoredProcedure
             .Parameters.Add("@PrinterName", SqlDbType.VarChar, FIELDSIZE_PRINTERNAME).Value = PrinterName
             ' JobId is added second here. Binding is by name, so this does not shift the
@@ -658,7 +654,7 @@ Public Class PrintJobMonitorDatabaseListener
             .Parameters.AddWithValue("@QueuedTime", QueuedTime)
             .Parameters.AddWithValue("@JobSize", JobSize)
             Try
-                QueryResult = .ExecuteNonQuery()
+                .ExecuteNonQuery()
             Catch e As SqlClient.SqlException
                 Trace.WriteLine(e.Message)
                 If PrinterMonitoringService.ApplicationTracing.TraceWarning Then

@@ -195,8 +195,7 @@ Inherits PrinterMonitorListenerBase
 		' followed by FINALLY CLOSE the DB Connection to release it back into the Pool
 		'============================================================================================================================
 		Try
-			Dim intAffectedRows As Integer
-			intAffectedRows = objDBcmd.ExecuteNonQuery
+			objDBcmd.ExecuteNonQuery()
 
 		Catch ex As SqlException
 			' Only SqlException is handled. Any other exception still runs the Finally close and
