@@ -13,7 +13,7 @@ Namespace CustomConfigurationSectionReaders
         Implements System.Configuration.IConfigurationSectionHandler
 
         Const SECTION_NAME As String = "printerEventListeners"
-        Const ATTRIBUTE_NAME As String = "printerEventListener"
+        Const ELEMENT_NAME As String = "printerEventListener"
 
         ''' <summary>
         ''' Runs once, before the first use of any shared member of this class.
@@ -47,7 +47,7 @@ Namespace CustomConfigurationSectionReaders
                 Dim newListener As NamedListener
                 For Each xNode In section.ChildNodes
                     Select Case xNode.Name
-                        Case ATTRIBUTE_NAME
+                        Case ELEMENT_NAME
                             If PrinterMonitoringService.ApplicationTracing.TraceVerbose Then
                                 Trace.WriteLine(xNode.InnerText, Me.GetType.ToString)
                             End If
@@ -83,7 +83,7 @@ Namespace CustomConfigurationSectionReaders
         Implements System.Configuration.IConfigurationSectionHandler
 
         Const SECTION_NAME As String = "printJobEventListeners"
-        Const ATTRIBUTE_NAME As String = "printJobEventListener"
+        Const ELEMENT_NAME As String = "printJobEventListener"
 
         Shared Sub New()
             If PrinterMonitoringService.ApplicationTracing.TraceVerbose Then
@@ -108,7 +108,7 @@ Namespace CustomConfigurationSectionReaders
 
                 For Each xNode In section.ChildNodes
                     Select Case xNode.Name
-                        Case ATTRIBUTE_NAME
+                        Case ELEMENT_NAME
                             If PrinterMonitoringService.ApplicationTracing.TraceVerbose Then
                                 Trace.WriteLine(xNode.InnerText, Me.GetType.ToString)
                             End If
@@ -229,7 +229,7 @@ Namespace CustomConfigurationSectionReaders
         Implements System.Configuration.IConfigurationSectionHandler
 
         Const SECTION_NAME As String = "monitoredPrinters"
-        Const ATTRIBUTE_NAME As String = "monitoredPrinter"
+        Const ELEMENT_NAME As String = "monitoredPrinter"
 
         Shared Sub New()
             If PrinterMonitoringService.ApplicationTracing.TraceVerbose Then
@@ -252,7 +252,7 @@ Namespace CustomConfigurationSectionReaders
                 Dim xNode As XmlNode
                 For Each xNode In section.ChildNodes
                     Select Case xNode.Name
-                        Case ATTRIBUTE_NAME
+                        Case ELEMENT_NAME
                             If PrinterMonitoringService.ApplicationTracing.TraceVerbose Then
                                 ' The attribute is spelled "DeviceName" with capitals, unlike
                                 ' "key" in the listener sections.
